@@ -71,7 +71,7 @@ Module DplExchange
         ' The first argument is only the drive letter. A colon is appended below, so "D" gives
         ' D:\CRESTAM\KPKG\WORK\DPLTMPFILE.csv.
         cadDrive = CmdArgs(0)
-        CsvPath = cadDrive & ":" & "\CRESTAM\KPKG\WORK\DPLTMPFILE.csv"
+        CsvPath = cadDrive & ":" & "\CRESTAM\KPKG\WORK\DPLTMPFILE.csv".Replace("\"c, Path.DirectorySeparatorChar)
         XmlPath = CmdArgs(1)
         ' When the input file is absent, the program returns before any XML file is created or any
         ' stylesheet is copied.
@@ -97,11 +97,11 @@ Module DplExchange
         WriteXmlFile(XmlPath)
         Dim fileTarget As String
         Dim fileTargetcopy As String
-        fileTarget = cadDrive & ":" & xslPath
-        ' With an output of C:\out\plan.xml this target becomes C:\out\\plan.xsl. The href written
+        fileTarget = cadDrive & ":" & xslPath.Replace("\"c, Path.DirectorySeparatorChar)
+        ' With an output of C:\out\plan.xml this target becomes C:\out\plan.xsl. The href written
         ' into the XML is the bare name plan.xsl, so the stylesheet has to sit in the same folder
         ' as the XML.
-        fileTargetcopy = Path.GetDirectoryName(XmlPath) & "\\" & xslName
+        fileTargetcopy = Path.GetDirectoryName(XmlPath) & Path.DirectorySeparatorChar & xslName
         ' This copy runs only if WriteXmlFile returns without an exception. The True argument
         ' overwrites a stylesheet already present under that name.
         Call File.Copy(fileTarget, fileTargetcopy, True)
