@@ -84,10 +84,10 @@ Public Class DplExchangeTests
         Assert.Equal("7", Values(doc, "Position/StartPoint/Gravity/@Z"))
         Assert.Equal("STAGE-1", Values(doc, "Position/StageCenter/@ObjName"))
         Assert.Equal("PANEL-1", Values(doc, "Position/PanelPoint/@ObjName"))
-        Assert.Equal("PIERCE-10|PIERCE-2", Values(doc, "PlacementParts/Pierce/PierceProperty/ObjName"))
         ' Text order: the rows with Id 10 come before those with Id 2.
         Assert.Equal("DIECENTER-10|DIECENTER-2", Values(doc, "Position/DieCenter/ObjName"))
         Assert.Equal("DIEPARTS-10|DIEPARTS-2", Values(doc, "PlacementParts/Construction/DieParts/ObjName"))
+        Assert.Equal("PIERCE-10|PIERCE-2", Values(doc, "PlacementParts/Pierce/PierceProperty/ObjName"))
         Assert.Equal("CAM-OBJ-10|CAM-OBJ-2", Values(doc, "PlacementParts/Cam/CamProperty/ObjName"))
         Assert.Equal("HOLE-OBJ-10|HOLE-OBJ-2", Values(doc, "ProcessingParts/HoleProcessing/Hole/ObjName"))
     End Sub
