@@ -101,7 +101,7 @@ Module DplExchange
         ' With an output of C:\out\plan.xml this target becomes C:\out\plan.xsl. The href written
         ' into the XML is the bare name plan.xsl, so the stylesheet has to sit in the same folder
         ' as the XML.
-        fileTargetcopy = Path.GetDirectoryName(XmlPath) & Path.DirectorySeparatorChar & xslName
+        fileTargetcopy = Path.Combine(Path.GetDirectoryName(XmlPath), xslName)
         ' This copy runs only if WriteXmlFile returns without an exception. The True argument
         ' overwrites a stylesheet already present under that name.
         Call File.Copy(fileTarget, fileTargetcopy, True)
@@ -290,12 +290,11 @@ Module DplExchange
         Dim numFg As Integer, j As Integer
 
         ' ***********************************************************************
-        If IsNothing(grpAL(code)) = True Then
+        If IsNothing(grpAL(code)) = True OrElse grpAL(code).Count = 0 Then
             Exit Sub
         End If
 
-        ' Only the first 01_Line row is used. At least one such row is required, because Item(0)
-        ' on an empty list throws.
+        ' Only the first 01_Line row is used. With no such row, no LineProduct is written.
         buf = grpAL(code).Item(0).ToString
         tbuf = Split(buf, ",")
 

@@ -134,6 +134,10 @@ Public Class DplExchangeTests
         For Each value In {"PRESS-A", "PRESS-B", "HOLE-OBJ-10", "HOLE-OBJ-2", "フロントフェンダー"}
             Assert.Contains(value, html.ToString())
         Next
+
+        ' An output named without a folder is written to the working folder, and so is its stylesheet.
+        DplExchange.Main({"D", "plan.xml"})
+        Assert.True(File.Exists("plan.xsl"))
     End Sub
 
 End Class
