@@ -121,8 +121,7 @@ Module DplExchange
         ' Field 0 of every stored line is the group tag. The writers never output it, so data
         ' fields start at index 1.
         Dim FileNo As Integer
-        Dim buf As String, lgrp As String
-        Dim tgrp As String, tlgrp As String
+        Dim buf As String
 
         ' ***********************************************************************
         Try
@@ -139,8 +138,7 @@ Module DplExchange
                     ' Fields are split on every comma with no quoting. A comma inside a value
                     ' shifts every later field index that the writers use.
                     For Each str As String In Split(buf, ",")
-                        tgrp = str
-                        Select Case tgrp
+                        Select Case str
                             Case "01_Line"     '加工工程名がLine
                                 grpAL(0).Add(buf)
                             Case "02_Press"    '加工工程名がPress
@@ -335,7 +333,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 1
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -394,7 +392,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer, obj As Integer
+        Dim icnt As Integer, obj As Integer
         Dim code As Integer = 2
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -460,7 +458,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 3
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -504,7 +502,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 4
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -545,7 +543,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 5
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -602,7 +600,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String, cnt As Integer
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 6
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -677,7 +675,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 7
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -721,7 +719,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 8
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -777,7 +775,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = 9
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
@@ -877,7 +875,7 @@ Module DplExchange
         ' -------------------------------------------------------------------
 
         Dim buf As String, tbuf() As String
-        Dim ptr As Integer, icnt As Integer
+        Dim icnt As Integer
         Dim code As Integer = Ngrp
         ' ***********************************************************************
         If IsNothing(grpAL(code)) = True Then
