@@ -55,7 +55,7 @@ Module DplExchange
         '   返り値    : なし
         ' -------------------------------------------------------------------
 
-        Dim CsvPath As String
+        Dim CsvFile As String
         Dim XmlPath As String
         Dim cnt As Integer
         Dim Flg As Boolean
@@ -71,11 +71,11 @@ Module DplExchange
         ' The first argument is only the drive letter. A colon is appended below, so "D" gives
         ' D:\CRESTAM\KPKG\WORK\DPLTMPFILE.csv.
         cadDrive = CmdArgs(0)
-        CsvPath = cadDrive & ":" & "\CRESTAM\KPKG\WORK\DPLTMPFILE.csv".Replace("\"c, Path.DirectorySeparatorChar)
+        CsvFile = cadDrive & ":" & CsvPath.Replace("\"c, Path.DirectorySeparatorChar)
         XmlPath = CmdArgs(1)
         ' When the input file is absent, the program returns before any XML file is created or any
         ' stylesheet is copied.
-        If Not File.Exists(CsvPath) Then
+        If Not File.Exists(CsvFile) Then
             Console.WriteLine("入力ファイルがありません")
             Exit Sub
         End If
@@ -86,7 +86,7 @@ Module DplExchange
         For cnt = 0 To Ngrp
             grpAL(cnt) = New ArrayList
         Next
-        Flg = ReadCsvFile(CsvPath)
+        Flg = ReadCsvFile(CsvFile)
         ' The stylesheet is renamed after the output file. For example, D:\out\plan.xml gives
         ' plan.xsl, and WriteXmlFile writes that name into the processing instruction.
         xslName = Path.GetFileNameWithoutExtension(XmlPath) & ".xsl"
