@@ -45,7 +45,7 @@ Module DplExchange
     Public xslName As String
 #End Region
 
-#Region "関数definesection"
+#Region "関数定義"
 
     ' ***********************************************************************
     Public Sub Main(ByVal CmdArgs() As String)
@@ -79,7 +79,7 @@ Module DplExchange
             Console.WriteLine("入力ファイルがありません")
             Exit Sub
         End If
-        ' CSVファイルを読み込み、ArrayListに仕館様する
+        ' CSVファイルを読み込み、ArrayListに格納する
         Flg = True
         ' Ngrp is the upper bound, so this creates eleven lists, 0 to 10. Every writer indexes
         ' these lists, so they must exist before ReadCsvFile runs.
